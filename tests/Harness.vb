@@ -29,6 +29,8 @@ Public Module Harness
                         failure = If(failure, ex)
                     End Try
                     If Not f.IsDisposed Then f.Close()
+                    ' A box left invalid by a failed check keeps the dialog open; end it all the same.
+                    If f.Visible Then f.Dispose()
                     timer.Start()
                 Next
             End Sub
