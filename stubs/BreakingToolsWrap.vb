@@ -34,14 +34,18 @@ Namespace BreakingToolsWrap
         ''' <summary>Checks the breaklines of the surface with the given object ID.</summary>
         Public Shared Sub getSurfacesCheckReport(surfaceId As IntPtr, param As CheckParameter, result As List(Of SegmentCheckData))
             For Each surface In ActiveDrawing.SurfaceList.Where(Function(s) s.ObjectID = surfaceId.ToInt64())
-                surface.Breaklines.ForEach(Sub(line) checkBreakline(line, param, result))
+                For Each line In surface.Breaklines
+                    checkBreakline(line, param, result)
+                Next
             Next
         End Sub
 
         ''' <summary>Checks the breakline figures of the survey project with the given GUID.</summary>
         Public Shared Sub getSurveyDBCheckReport(projectGuid As String, param As CheckParameter, result As List(Of SegmentCheckData))
             For Each project In ActiveDrawing.ProjectList.Where(Function(p) p.ProjectGUID = projectGuid)
-                project.FigureList.Where(Function(f) f.IsBreakline).ToList().ForEach(Sub(f) checkBreakline(f, param, result))
+                For Each figure In project.FigureList.Where(Function(f) f.IsBreakline)
+                    checkBreakline(figure, param, result)
+                Next
             Next
         End Sub
 
@@ -49,7 +53,9 @@ Namespace BreakingToolsWrap
         Public Shared Sub getSurveyFigCheckReport(param As CheckParameter, result As List(Of SegmentCheckData))
             Dim drawing = ActiveDrawing
             For Each project In drawing.ProjectList
-                project.FigureList.Where(Function(f) f.IsBreakline AndAlso f.IsInDrawing(drawing)).ToList().ForEach(Sub(f) checkBreakline(f, param, result))
+                For Each figure In project.FigureList.Where(Function(f) f.IsBreakline AndAlso f.IsInDrawing(drawing))
+                    checkBreakline(figure, param, result)
+                Next
             Next
         End Sub
 
