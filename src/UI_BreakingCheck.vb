@@ -117,8 +117,8 @@ Public Class UI_BreakingCheck
 
         'get report in html path
         Dim strHtmlReportPath As String
-        ' On any failure the bar is closed and the method returns before the browser step; the
-        ' exception is neither shown nor rethrown, so no report file opens.
+        ' On any failure the bar is closed, the error is shown and the method returns before the
+        ' browser step, so no report file opens.
         Try
             'output html file
             strHtmlReportPath = Report.ReportConverter.GetRandomTempHtmlPath()
@@ -133,6 +133,7 @@ Public Class UI_BreakingCheck
         Catch ex As Exception
 
             Me.ctlProgressBar.ProgressEnd()
+            ReportUtilities.ACADMsgBox(ex.Message)
             Return
         End Try
 

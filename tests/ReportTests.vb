@@ -92,7 +92,7 @@ Public Class ReportTests
                 d.Group_CheckList.ListView_CheckSource.Items(1).Checked = False
                 Dim missing = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "report.txt")
                 d.TextBox_SaveReport.Text = missing
-                d.Button_CreateReport.PerformClick()
+                Assert.Contains(Messages(AddressOf d.Button_CreateReport.PerformClick), Function(m) m IsNot Nothing AndAlso m.Contains(missing))
                 Assert.Equal({3, 0}, {d.ProgressBar_Creating.Maximum, d.ProgressBar_Creating.Value})
                 Assert.False(File.Exists(missing))
             End Sub)
