@@ -38,10 +38,9 @@ Public Class LocalizationUtilities
 
                     lcid = GetUserDefaultLCID()
 
-                    ' The cached culture is rebuilt only when the locale ID itself differs.
-                    If m_ciOld.LCID <> lcid Then
-                        m_ciOld = New CultureInfo(lcid)
-                    End If
+                    ' Rebuilt also when only the separators changed under the same locale ID.
+                    m_ciOld.ClearCachedData()
+                    m_ciOld = New CultureInfo(lcid)
                 End If
             End If
         End If
