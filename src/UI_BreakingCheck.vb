@@ -93,7 +93,7 @@ Public Class UI_BreakingCheck
     End Sub
 
     Private Sub Button_Help_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button_Help.Click
-        ReportUtilities.OpenHelp("IDH_AECC_SURFACE_BREAKLINE_CHECK_REPORT_DLG")
+        ReportUtilities.OpenHelp(ReportUtilities.IDH_AECC_SURFACE_BREAKLINE_CHECK_REPORT_DLG)
     End Sub
     ''' <summary>
     ''' Help event triggered by pressing F1 or the Help button
