@@ -70,7 +70,6 @@ Public Class BreakingCheckList
             ListView_CheckSource.Columns.Add(My.Resources.LocalizedStrings.BreakingCheckList_Column_Include, 50, HorizontalAlignment.Left)
             ListView_CheckSource.Columns.Add(My.Resources.LocalizedStrings.BreakingCheckList_Column_Name, 100, HorizontalAlignment.Left)
             ListView_CheckSource.Columns.Add(My.Resources.LocalizedStrings.BreakingCheckList_Column_Path, 150, HorizontalAlignment.Left)
-            Dim ap = ReportUtilities.AeccSurveyDoc.CurrentProject
             For Each sp As IAeccSurveyProject In ReportUtilities.AeccSurveyDoc.Projects
                 Dim nW As New ListViewItem
                 ' Tag keeps the project object, so a checked row leads back to it.

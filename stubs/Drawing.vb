@@ -134,11 +134,5 @@ Namespace HostStub
                 Return ProjectList
             End Get
         End Property
-
-        Public ReadOnly Property CurrentProject As IAeccSurveyProject Implements IAeccSurveyDocument.CurrentProject
-            Get
-                Return ProjectList.FirstOrDefault()
-            End Get
-        End Property
     End Class
 End Namespace

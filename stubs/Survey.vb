@@ -19,7 +19,6 @@ End Namespace
 Namespace Autodesk.AECC.Interop.UiSurvey
     Public Interface IAeccSurveyDocument
         ReadOnly Property Projects As IEnumerable(Of Global.Autodesk.AECC.Interop.Survey.IAeccSurveyProject)
-        ReadOnly Property CurrentProject As Global.Autodesk.AECC.Interop.Survey.IAeccSurveyProject
     End Interface
 
     Public Interface IAeccSurveyApplication
