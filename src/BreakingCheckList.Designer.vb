@@ -25,7 +25,7 @@ Partial Class BreakingCheckList
         Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(BreakingCheckList))
         Me.Group_List = New System.Windows.Forms.GroupBox()
-        Me.CheckBox1 = New System.Windows.Forms.CheckBox()
+        Me.CheckBox_SelectAll = New System.Windows.Forms.CheckBox()
         Me.TableLayoutPanel1 = New System.Windows.Forms.TableLayoutPanel()
         Me.Radio_SurveyDB = New System.Windows.Forms.RadioButton()
         Me.Radio_SurveyFig = New System.Windows.Forms.RadioButton()
@@ -39,17 +39,17 @@ Partial Class BreakingCheckList
         'Group_List
         '
         resources.ApplyResources(Me.Group_List, "Group_List")
-        Me.Group_List.Controls.Add(Me.CheckBox1)
+        Me.Group_List.Controls.Add(Me.CheckBox_SelectAll)
         Me.Group_List.Controls.Add(Me.TableLayoutPanel1)
         Me.Group_List.Controls.Add(Me.ListView_CheckSource)
         Me.Group_List.Name = "Group_List"
         Me.Group_List.TabStop = False
         '
-        'CheckBox1
+        'CheckBox_SelectAll
         '
-        resources.ApplyResources(Me.CheckBox1, "CheckBox1")
-        Me.CheckBox1.Name = "CheckBox1"
-        Me.CheckBox1.UseVisualStyleBackColor = True
+        resources.ApplyResources(Me.CheckBox_SelectAll, "CheckBox_SelectAll")
+        Me.CheckBox_SelectAll.Name = "CheckBox_SelectAll"
+        Me.CheckBox_SelectAll.UseVisualStyleBackColor = True
         '
         'TableLayoutPanel1
         '
@@ -106,5 +106,5 @@ Partial Class BreakingCheckList
     Friend WithEvents Radio_SurveyFig As System.Windows.Forms.RadioButton
     Friend WithEvents Radio_SurveyDB As System.Windows.Forms.RadioButton
     Friend WithEvents ToolTipCheckList As System.Windows.Forms.ToolTip
-    Friend WithEvents CheckBox1 As CheckBox
+    Friend WithEvents CheckBox_SelectAll As CheckBox
 End Class

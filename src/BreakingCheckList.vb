@@ -55,7 +55,7 @@ Public Class BreakingCheckList
 
     Private Sub Radio_SurveyDB_CheckedChanged(sender As Object, e As EventArgs) Handles Radio_SurveyDB.CheckedChanged
         If Radio_SurveyDB.Checked = True Then
-            CheckBox1.Enabled = True
+            CheckBox_SelectAll.Enabled = True
             ' Clear removes the columns as well as the rows, so each mode adds its own columns
             ' again below.
             ListView_CheckSource.Clear()
@@ -85,8 +85,8 @@ Public Class BreakingCheckList
     Private Sub Radio_SurveyFig_CheckedChanged(sender As Object, e As EventArgs) Handles Radio_SurveyFig.CheckedChanged
         Dim sp As IAeccSurveyProject
         If Radio_SurveyFig.Checked Then
-            ' CheckBox1 sets every row's check, and figure rows have none.
-            CheckBox1.Enabled = False
+            ' CheckBox_SelectAll sets every row's check, and figure rows have none.
+            CheckBox_SelectAll.Enabled = False
             ListView_CheckSource.Clear()
             ListView_CheckSource.View = View.Details
             ListView_CheckSource.CheckBoxes = False
@@ -119,7 +119,7 @@ Public Class BreakingCheckList
 
     Private Sub Radio_Surface_CheckedChanged(sender As Object, e As EventArgs) Handles Radio_Surface.CheckedChanged
         If Radio_Surface.Checked = True Then
-            CheckBox1.Enabled = True
+            CheckBox_SelectAll.Enabled = True
             ListView_CheckSource.Clear()
             ListView_CheckSource.View = View.Details
             ListView_CheckSource.CheckBoxes = True
@@ -167,9 +167,9 @@ Public Class BreakingCheckList
     ''' Applies the box's state to every row in the current list, replacing any checks made one by
     ''' one.
     ''' </summary>
-    Private Sub CheckBox1_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBox1.CheckedChanged
+    Private Sub CheckBox_SelectAll_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBox_SelectAll.CheckedChanged
         For Each l As ListViewItem In Me.ListView_CheckSource.Items
-            l.Checked = CheckBox1.Checked
+            l.Checked = CheckBox_SelectAll.Checked
         Next
     End Sub
 End Class

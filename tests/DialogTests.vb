@@ -40,11 +40,11 @@ Public Class DialogTests
                 ChooseMode(d, d.Group_CheckList.Radio_SurveyFig, False)
                 Assert.Equal({"EOP", "CL"}, rows())
                 Assert.Equal(2, list.Columns.Count)
-                Assert.False(list.CheckBoxes Or d.Group_CheckList.CheckBox1.Enabled)
+                Assert.False(list.CheckBoxes Or d.Group_CheckList.CheckBox_SelectAll.Enabled)
 
                 ChooseMode(d, d.Group_CheckList.Radio_Surface, False)
                 Assert.Equal({"|Road|Main road", "|Pond|Pond bed"}, rows())
-                Assert.True(list.CheckBoxes And d.Group_CheckList.CheckBox1.Enabled)
+                Assert.True(list.CheckBoxes And d.Group_CheckList.CheckBox_SelectAll.Enabled)
             End Sub)
     End Sub
 
@@ -54,9 +54,9 @@ Public Class DialogTests
             Sub(d)
                 Dim items = d.Group_CheckList.ListView_CheckSource.Items.Cast(Of ListViewItem)()
                 items.First().Checked = True
-                d.Group_CheckList.CheckBox1.Checked = True
+                d.Group_CheckList.CheckBox_SelectAll.Checked = True
                 Assert.True(items.All(Function(i) i.Checked))
-                d.Group_CheckList.CheckBox1.Checked = False
+                d.Group_CheckList.CheckBox_SelectAll.Checked = False
                 Assert.True(items.All(Function(i) Not i.Checked))
             End Sub)
     End Sub

@@ -72,7 +72,7 @@ Public Module Harness
 
     Public Sub ChooseMode(dialog As UI_BreakingCheck, radio As RadioButton, Optional checkAll As Boolean = True)
         radio.Checked = True
-        dialog.Group_CheckList.CheckBox1.Checked = False
-        dialog.Group_CheckList.CheckBox1.Checked = checkAll
+        dialog.Group_CheckList.CheckBox_SelectAll.Checked = False
+        dialog.Group_CheckList.CheckBox_SelectAll.Checked = checkAll
     End Sub
 End Module

@@ -25,7 +25,7 @@ Public Class ReportTests
                 ChooseMode(d, d.Group_CheckList.Radio_Surface, False)
                 Assert.Contains(Strings.BreakingCheckList_Msg_NoSurface, Messages(Sub() Assert.Null(CreateReport(d, ".txt"))))
                 d.numericDeltaZ.Value = 5
-                d.Group_CheckList.CheckBox1.Checked = True
+                d.Group_CheckList.CheckBox_SelectAll.Checked = True
                 Dim text = CreateReport(d, ".txt")
                 Assert.Equal({Strings.BreakingCheck_Html_Title, Strings.ReportWriter_CreatedBy & Environment.UserName}, text.Split({vbCrLf, vbLf}, StringSplitOptions.None).Take(2))
                 Assert.Contains(Strings.BreakingCheck_Html_SurfaceName & " Pond", text)
