@@ -71,13 +71,13 @@ Public Class BreakingCheckList
             ListView_CheckSource.Columns.Add(My.Resources.LocalizedStrings.BreakingCheckList_Column_Name, 100, HorizontalAlignment.Left)
             ListView_CheckSource.Columns.Add(My.Resources.LocalizedStrings.BreakingCheckList_Column_Path, 150, HorizontalAlignment.Left)
             For Each sp As IAeccSurveyProject In ReportUtilities.AeccSurveyDoc.Projects
-                Dim nW As New ListViewItem
+                Dim newItem As New ListViewItem
                 ' Tag keeps the project object, so a checked row leads back to it.
-                nW.Tag = sp
-                nW.SubItems.Add(sp.Name)
-                nW.SubItems.Add(sp.Path)
+                newItem.Tag = sp
+                newItem.SubItems.Add(sp.Name)
+                newItem.SubItems.Add(sp.Path)
 
-                ListView_CheckSource.Items.Add(nW)
+                ListView_CheckSource.Items.Add(newItem)
             Next
         End If
     End Sub
@@ -104,10 +104,10 @@ Public Class BreakingCheckList
                     ' Only breakline figures present in the current drawing are listed. VB's And
                     ' does not short-circuit, so IsInDrawing runs for every figure.
                     If f.IsBreakline And f.IsInDrawing(ReportUtilities.AeccDb) Then
-                        Dim nW As New ListViewItem
-                        nW.Text = f.Name
+                        Dim newItem As New ListViewItem
+                        newItem.Text = f.Name
 
-                        ListView_CheckSource.Items.Add(nW)
+                        ListView_CheckSource.Items.Add(newItem)
                     End If
                 Next
                 sp.Close()
@@ -134,13 +134,13 @@ Public Class BreakingCheckList
                 ' Only TIN surfaces are listed. Other surface types are skipped.
                 If s.Type = AeccSurfaceType.aeccTinSurface Then
 
-                    Dim nW As New ListViewItem
+                    Dim newItem As New ListViewItem
                     ' Tag keeps the surface object, so a checked row leads back to it.
-                    nW.Tag = s
-                    nW.SubItems.Add(s.DisplayName)
-                    nW.SubItems.Add(s.Description)
+                    newItem.Tag = s
+                    newItem.SubItems.Add(s.DisplayName)
+                    newItem.SubItems.Add(s.Description)
 
-                    ListView_CheckSource.Items.Add(nW)
+                    ListView_CheckSource.Items.Add(newItem)
                 End If
             Next
         End If
